@@ -21,10 +21,10 @@ Partial Public Class Main
     ''' it over FTP or to the attached drive.
     ''' </summary>
     Private Sub ProcessSaveWorker()
-        STFSSortList(LocalSTFS)
+        LocalSTFS.CloseIO()
         Application.DoEvents()
         Dim easysave As ISOLib.CONPackage.Initialize = ISOLib.CONPackage.SmartOpen(Me.FilePath)
-        Dim tmphash = StreamToBytes(easysave, RevertAddress(LocalEntry))
+        Dim tmphash = easysave.StreamToBytes(LocalEntry)
         Dim hash() As Byte
         Dim easy2 As New PackageIO.IO(tmphash, PackageIO.Endian.Big, 0L)
         easy2.Seek(0L)
@@ -39,21 +39,21 @@ Partial Public Class Main
         ' changing the entry's length.
         easy2.Seek(easy2.Length - 16)
         easy2.Write(hash)
-        ReleaseStream(easy2, True, True)
+        easy2.Close(True, True)
         ' The entry is written back at the same address it was read from, so the package layout
         ' stays the same.
-        Dim doit = WriteEntryBackIn(easysave, tmphash, RevertAddress(LocalEntry))
+        Dim doit = easysave.WriteEntryBackIn(tmphash, LocalEntry)
         easysave.Close()
         ' The package is reopened after the raw write so that re-signing covers the updated entry
         ' data.
-        OpenSTFSPackage(Me)
-        LocalSTFS = TSmartOpen(Me.FilePath, Nothing)
-        Dim crt As X360.STFS.RSAParams = GetRSAParams(Me.KeyVaultPath)
+        ExtractKeyVault()
+        LocalSTFS = New STFSPackage(Me.FilePath, Nothing)
+        Dim crt As X360.STFS.RSAParams = New X360.STFS.RSAParams(Me.KeyVaultPath)
         ' Invalid key data stops the worker here, before the temp folder is removed and before any
         ' transfer.
         If crt.Valid Then
             Application.DoEvents()
-            Dim open As Boolean = Resign(LocalSTFS, crt)
+            Dim open As Boolean = LocalSTFS.Resign(crt)
         Else
             Throw New Exception(ResourceStrings.GetString(7591))
         End If
@@ -62,52 +62,52 @@ Partial Public Class Main
         End If
         If FTPLoaded Then
             Application.DoEvents()
-            SupressRequest(Me, FormatText(PrepareText(ResourceStrings.GetString(7702))))
+            Status = ReplaceText(ResourceStrings.GetString(7702))
             Application.DoEvents()
-            Dim vds As MemoryStream = SendFilesFTP(Me, FTPadress, ResourceStrings.GetString(2136) & Storage & ResourceStrings.GetString(2139) & Profile & ResourceStrings.GetString(2226), SaveName, Username, Password)
-            Application.DoEvents() : SlaveReady(Me)
+            Dim vds As MemoryStream = Upload(FTPadress, ResourceStrings.GetString(2136) & Storage & ResourceStrings.GetString(2139) & Profile & ResourceStrings.GetString(2226), SaveName, Username, Password)
+            Application.DoEvents() : Refresh()
             Application.DoEvents()
-            SupressRequest(Me, ResourceStrings.GetString(7745))
+            Status = ResourceStrings.GetString(7745)
             ReadOnlyOff(FirstActionControl(), True)
             ReadOnlyOff(SecondActionControl(), True)
             MessageBox.Show(ResourceStrings.GetString(7766), ResourceStrings.GetString(7847), MessageBoxButtons.OK, MessageBoxIcon.Information)
-            SupressRequest(Me, ResourceStrings.GetString(828))
-            StockLoad(Me, True)
+            Status = ResourceStrings.GetString(828)
+            enable = True
             delayedreboot(RebootDelay())
         ElseIf driveon = True Then
             Application.DoEvents()
             ClosePackage()
             driveon = True
-            Dim toredisk As CLKsFATXLib.Folder = FindFolder(Me, ResourceStrings.GetString(1150) & Profile & ResourceStrings.GetString(1177))
+            Dim toredisk As CLKsFATXLib.Folder = FolderFromPath(ResourceStrings.GetString(1150) & Profile & ResourceStrings.GetString(1177))
             Application.DoEvents()
-            OpenSubFoldersFromFileName(FileFromEntry(toredisk, SaveName))
+            toredisk.GetFile(SaveName).Delete()
             Application.DoEvents()
-            Dim toremove As CLKsFATXLib.Folder = FindFolder(Me, ResourceStrings.GetString(1150) & Profile & ResourceStrings.GetString(1177))
-            SupressRequest(Me, ResourceStrings.GetString(7856))
+            Dim toremove As CLKsFATXLib.Folder = FolderFromPath(ResourceStrings.GetString(1150) & Profile & ResourceStrings.GetString(1177))
+            Status = ResourceStrings.GetString(7856)
             Application.DoEvents()
-            Dim WritingSave As CLKsFATXLib.Structs.WriteResult = CAT_FILE.Extract_File(toremove, Me.FilePath)
-            Dim bunbreak As CLKsFATXLib.Folder = FindFolder(Me, ResourceStrings.GetString(1150) & Profile & ResourceStrings.GetString(1177))
+            Dim WritingSave As CLKsFATXLib.Structs.WriteResult = toremove.CreateNewFile(Me.FilePath)
+            Dim bunbreak As CLKsFATXLib.Folder = FolderFromPath(ResourceStrings.GetString(1150) & Profile & ResourceStrings.GetString(1177))
             Application.DoEvents()
-            SetParent(FileFromEntry(bunbreak, EntryName(ItemFromText(Me, FilePath))), SaveName)
+            bunbreak.GetFile(Path.GetFileName(FilePath)).Rename(SaveName)
             Application.DoEvents()
-            SlaveReady(Me)
-            SupressRequest(Me, ResourceStrings.GetString(7745))
+            Refresh()
+            Status = ResourceStrings.GetString(7745)
             ReadOnlyOff(FirstActionControl(), True)
             ReadOnlyOff(SecondActionControl(), True)
             MessageBox.Show(ResourceStrings.GetString(7907), ResourceStrings.GetString(7847), MessageBoxButtons.OK, MessageBoxIcon.Information)
-            SupressRequest(Me, ResourceStrings.GetString(828))
-            StockLoad(Me, True)
+            Status = ResourceStrings.GetString(828)
+            enable = True
             delayedreboot(RebootDelay())
         End If
         ' This finish is reached on every path, including when neither FTP nor a drive is the
         ' target.
-        SlaveReady(Me)
-        SupressRequest(Me, ResourceStrings.GetString(7745))
+        Refresh()
+        Status = ResourceStrings.GetString(7745)
         ReadOnlyOff(FirstActionControl(), True)
         ReadOnlyOff(SecondActionControl(), True)
         Dim tyhj = MessageBox.Show(ResourceStrings.GetString(7980), ResourceStrings.GetString(7847), MessageBoxButtons.OK, MessageBoxIcon.Information)
-        SupressRequest(Me, ResourceStrings.GetString(828))
-        StockLoad(Me, True)
+        Status = ResourceStrings.GetString(828)
+        enable = True
         delayedreboot(RebootDelay())
     End Sub
 
@@ -116,7 +116,7 @@ Partial Public Class Main
     ''' the result and starts the worker thread. Nothing happens when no save path is set.
     ''' </summary>
     Private Sub WriteSaveEntries()
-        StockLoad(Me, False)
+        enable = False
         If save Is Nothing Then
             Exit Sub
         End If
@@ -126,9 +126,9 @@ Partial Public Class Main
         ReadOnlyOff(FirstActionControl(), False)
         ReadOnlyOff(SecondActionControl(), False)
         Application.DoEvents()
-        SupressRequest(Me, ResourceStrings.GetString(8043))
+        Status = ResourceStrings.GetString(8043)
         Application.DoEvents()
-        If GDFX_COTD.files.Length > 0 Then
+        If _entries.Length > 0 Then
             Try
                 Dim T As Integer = 0
                 Dim i As Integer
@@ -139,8 +139,8 @@ Partial Public Class Main
                 ' Each header holds the name, the little-endian size, two fixed strings at +0xC,
                 ' the little-endian starting block, and a zero 32-bit word. Size and block are
                 ' little-endian even though the stream defaults to big-endian.
-                For i = T To EntryCount(Me) - 1
-                    SupressRequest(Me, FormatText(PrepareText(ProgressText(i + 1, _entries.Length, 0) & ResourceStrings.GetString(8072) & (i + 1) & ResourceStrings.GetString(2136) & _entries.Length & ResourceStrings.GetString(8107) & _entries(i).Path)))
+                For i = T To UsedSlotCount() - 1
+                    Status = ReplaceText(GetPercent(i + 1, _entries.Length, 0) & ResourceStrings.GetString(8072) & (i + 1) & ResourceStrings.GetString(2136) & _entries.Length & ResourceStrings.GetString(8107) & _entries(i).Path)
                     X = New PackageIO.IO(save, PackageIO.Endian.Big, 0L, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite)
                     X.Seek(_entries(i).HeaderAddress)
                     X.WriteString(_entries(i).Name)
@@ -151,27 +151,27 @@ Partial Public Class Main
                     X.Write(_entries(i).StartingBlock, PackageIO.Endian.Little)
                     X.Write(0UI, PackageIO.Endian.Little)
                     X.Close()
-                    ReleaseStream(X, True, True)
+                    X.Close(True, True)
                 Next
                 ' Slots from EntryCount up to files.Length are overwritten with placeholder text.
                 ' _entries must have at least files.Length items.
-                z = EntryCount(Me)
-                For z = z To GDFX_COTD.files.Length - 1
-                    SupressRequest(Me, FormatText(PrepareText(ProgressText(z + 1, _entries.Length, 0) & ResourceStrings.GetString(8072) & (z + 1) & ResourceStrings.GetString(2136) & _entries.Length & ResourceStrings.GetString(8107) & _entries(z).Path)))
-                    xx = FormatText(PrepareText(ResourceStrings.GetString(8148)))
+                z = UsedSlotCount()
+                For z = z To _entries.Length - 1
+                    Status = ReplaceText(GetPercent(z + 1, _entries.Length, 0) & ResourceStrings.GetString(8072) & (z + 1) & ResourceStrings.GetString(2136) & _entries.Length & ResourceStrings.GetString(8107) & _entries(z).Path)
+                    xx = ReplaceText(ResourceStrings.GetString(8148))
                     Y = New PackageIO.IO(save, PackageIO.Endian.Big, 0L, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite)
                     Y.Seek(_entries(z).HeaderAddress)
                     Y.WriteString(xx)
                     Y.Close()
-                    ReleaseStream(Y, True, True)
+                    Y.Close(True, True)
                 Next
             Catch ex As Exception
                 End
             End Try
         End If
-        SupressRequest(Me, ResourceStrings.GetString(8261))
+        Status = ResourceStrings.GetString(8261)
         Application.DoEvents()
-        Dim fx = savegames.GetFileMetaData(GameData.Direct_Get.Text, Me.save)
+        Dim fx = File.OpenRead(Me.save)
         Dim lxm As DJsIO = New DJsIO(fx, True)
         ' If replacing the entry fails, the worker is never started.
         If Not Me.LocalEntry.Replace(lxm) Then

@@ -120,7 +120,7 @@ Partial Public NotInheritable Class Main
     End Sub
 
     Private Sub OnReloadDriveClicked(sender As System.Object, e As System.EventArgs)
-        If Drive Is Nothing Then Exit Sub
+        If SelectedDrive Is Nothing Then Exit Sub
         SlaveThread = New Threading.Thread(AddressOf closedrive)
 
         SlaveThread.Priority = Threading.ThreadPriority.AboveNormal
@@ -143,7 +143,7 @@ Partial Public NotInheritable Class Main
         If lstItems.Items.Count > 0 Then
             Try
                 Application.DoEvents()
-                For i As Integer = 0 To EntryCount - 1
+                For i As Integer = 0 To UsedSlotCount() - 1
                     Application.DoEvents()
                     Me.Text = GetPercent(i + 1, _entries.Length, 0) & "% - " & (i + 1) & " / " & _entries.Length & " - " & _entries(i).Name
                     Application.DoEvents()
@@ -170,7 +170,7 @@ Partial Public NotInheritable Class Main
                 ' List rows past EntryCount only get their first four bytes zeroed, which empties
                 ' those slots. _entries must have at least as many elements as lstItems has rows,
                 ' or indexing fails.
-                For k As Integer = EntryCount To lstItems.Items.Count - 1
+                For k As Integer = UsedSlotCount() To lstItems.Items.Count - 1
                     Application.DoEvents()
                     Me.Text = GetPercent(k + 1, _entries.Length, 0) & "% - " & (k + 1) & " / " & _entries.Length & " - " & _entries(k).Name
                     Application.DoEvents()

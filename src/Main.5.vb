@@ -32,9 +32,9 @@ Partial Public NotInheritable Class Main
             ' _entries is indexed by row position, so it must stay aligned with ListView1.
             ' changeType reads the row, so it runs after the sub-items are written.
             _entries(ListView1.SelectedItems(0).Index).changeType(ListView1.SelectedItems(0))
-            Label4.Text = sHow().ToString()
+            Label4.Text = UsedSlotCount().ToString()
             Label8.Text = ListView1.Items.Count.ToString()
-            Label6.Text = sChar().ToString()
+            Label6.Text = EmptySlotCount().ToString()
             ButtonSave.Enabled = True
         Catch
         End Try
@@ -92,9 +92,9 @@ Partial Public NotInheritable Class Main
                     ListView2.EnsureVisible(row.Index)
                     row.SubItems(4).Text = TextBox3.Text
                     _entries(row.Index).changeType(row)
-                    Label4.Text = sHow().ToString()
+                    Label4.Text = UsedSlotCount().ToString()
                     Label8.Text = ListView1.Items.Count.ToString()
-                    Label6.Text = sChar().ToString()
+                    Label6.Text = EmptySlotCount().ToString()
                     ButtonSave.Enabled = True
                 End If
             Next
@@ -115,11 +115,11 @@ Partial Public NotInheritable Class Main
         Application.DoEvents()
         MessageBox.Show(Me, ResourceStrings.getString(10804))
         Application.DoEvents()
-        Dim result As DialogResult = GameData.SaveAccess.Instance.ShowDialog()
+        Dim result As DialogResult = SaveAccess.ShowDialog()
         ' Loading happens only when driveon is set. Otherwise the method just shows the final
         ' message.
         If driveon Then
-            Dim folder As CLKsFATXLib.Folder = GetDriveFolder(ResourceStrings.getString(1150) & Profile & ResourceStrings.getString(1177))
+            Dim folder As CLKsFATXLib.Folder = FolderFromPath(ResourceStrings.getString(1150) & Profile & ResourceStrings.getString(1177))
             Application.DoEvents()
             ' The save is copied to Temp, and from here on all reads and writes use that local
             ' copy.

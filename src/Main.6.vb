@@ -27,13 +27,13 @@ Do you wish to Continue?", "Warning", MessageBoxButtons.YesNo) = DialogResult.Ye
             Application.DoEvents()
             Me.Text = ""
             Application.DoEvents()
-            Dim mem As MemoryStream = Download_ftp(Me, FTPadress, "" & Storage & "" & Profile & "/Save.dat", SaveName, Username, Password)
+            Dim mem As MemoryStream = Download(FTPadress, "" & Storage & "" & Profile & "/Save.dat", SaveName, Username, Password)
             Application.DoEvents()
             ' Loading goes on only once FilePath is set, otherwise it returns without an error.
             If FilePath Is Nothing Then Exit Sub
             If Not File.Exists(FilePath) Then Throw New Exception("Save not Found!")
             ValidatePackage()
-            Dim lstitem As String = GetSelectedSave(Me)
+            Dim lstitem As String = SaveName
             Log = New LogRecord()
             ' The file is opened for read and write with shared access, so other handles to the
             ' same file are not locked out.
@@ -51,7 +51,7 @@ Do you wish to Continue?", "Warning", MessageBoxButtons.YesNo) = DialogResult.Ye
     End Sub
     Private Sub OnShowDialogClick(ByVal sender As Object, ByVal e As EventArgs)
         If FilePath Is Nothing Then Exit Sub
-        Dim X As DialogResult = Options.ShowDialog()
+        Dim X As DialogResult = Statics.ShowDialog()
     End Sub
     Private Sub OnSelectionChanged(ByVal sender As Object, ByVal e As EventArgs)
         ' Only the first selected row is reset, even when several rows are selected.
@@ -61,10 +61,10 @@ Do you wish to Continue?", "Warning", MessageBoxButtons.YesNo) = DialogResult.Ye
         lstSaveSlots.SelectedItems(0).SubItems(2).Text = ""
         ' Sub-item 3 is never cleared, so that column keeps its old text.
         lstSaveSlots.SelectedItems(0).SubItems(4).Text = ""
-        _entries(lstSaveSlots.SelectedItems(0).Index).ChangeItem(lstSaveSlots.SelectedItems(0))
-        lblGetChrName.Text = CountLoaded(Me).ToString()
+        _entries(lstSaveSlots.SelectedItems(0).Index).changeType(lstSaveSlots.SelectedItems(0))
+        lblGetChrName.Text = UsedSlotCount().ToString()
         lblGetChrLvl.Text = lstSaveSlots.SelectedItems.Count.ToString()
-        lblGetChrT.Text = CountChanged(Me).ToString()
+        lblGetChrT.Text = EmptySlotCount().ToString()
     End Sub
     Private Sub OnItemsRefresh(ByVal sender As Object, ByVal e As EventArgs)
         If lstSaveSlots.SelectedItems.Count = 0 Then Return
@@ -74,10 +74,10 @@ Do you wish to Continue?", "Warning", MessageBoxButtons.YesNo) = DialogResult.Ye
             item.SubItems(1).Text = ""
             item.SubItems(2).Text = ""
             item.SubItems(4).Text = ""
-            _entries(item.Index).ChangeItem(item)
-            lblGetChrName.Text = CountLoaded(Me).ToString()
+            _entries(item.Index).changeType(item)
+            lblGetChrName.Text = UsedSlotCount().ToString()
             lblGetChrLvl.Text = lstSaveSlots.SelectedItems.Count.ToString()
-            lblGetChrT.Text = CountChanged(Me).ToString()
+            lblGetChrT.Text = EmptySlotCount().ToString()
         Next
     End Sub
     Private Sub OnMenuOpening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
@@ -127,10 +127,10 @@ Do you wish to Continue?", "Warning", MessageBoxButtons.YesNo) = DialogResult.Ye
                         item.SubItems(2).Text = txtValue.Text
                     End If
                     item.SubItems(4).Text = txtInfo.Text
-                    _entries(item.Index).ChangeItem(item)
-                    lblGetChrName.Text = CountLoaded(Me).ToString()
+                    _entries(item.Index).changeType(item)
+                    lblGetChrName.Text = UsedSlotCount().ToString()
                     lblGetChrLvl.Text = lstSaveSlots.SelectedItems.Count.ToString()
-                    lblGetChrT.Text = CountChanged(Me).ToString()
+                    lblGetChrT.Text = EmptySlotCount().ToString()
                     btnSave.Enabled = True
                 End If
             Next

@@ -20,7 +20,7 @@ Partial Public NotInheritable Class Main
         Dim nF As Folder = Nothing
         Dim Current = ""
         Dim Dir = Path.Split("\"c)
-        For Each I In Dev.Folders
+        For Each I In SelectedDrive.Folders
             If I.Name.ToLower = Dir(0).ToLower Then
                 nF = I
                 Current &= I.Name
@@ -57,7 +57,7 @@ Partial Public NotInheritable Class Main
         Dim nF As Folder = Nothing
         Dim Current = ""
         Dim Dir = Path.Split("\"c)
-        For Each I In Dev.Folders
+        For Each I In SelectedDrive.Folders
             If I.Name.ToLower = Dir(0).ToLower Then
                 nF = I
                 Current &= I.Name
@@ -93,8 +93,8 @@ Partial Public NotInheritable Class Main
             My.Computer.FileSystem.CreateDirectory(My.Application.Info.DirectoryPath & "\ArmoredCoreBackups")
         End If
         ' A backup is kept per SaveName; an existing one is replaced only if the user answers Yes.
-        If Not IO.File.Exists(My.Application.Info.DirectoryPath & "\ArmoredCoreBackups\" & SaveName) Then
-            IO.File.Copy(FilePath, My.Application.Info.DirectoryPath & "\ArmoredCoreBackups\" & SaveName)
+        If Not System.IO.File.Exists(My.Application.Info.DirectoryPath & "\ArmoredCoreBackups\" & SaveName) Then
+            System.IO.File.Copy(FilePath, My.Application.Info.DirectoryPath & "\ArmoredCoreBackups\" & SaveName)
             Dim so As New DialogResult
             so = MessageBox.Show("A Directory was Created For Backup Files." & vbNewLine & "Press yes to continue" & vbNewLine & "(Don't Forget To Backup Your Files)", "Backup Dir Created")
         Else
@@ -103,8 +103,8 @@ Partial Public NotInheritable Class Main
             If restoreResult = Windows.Forms.DialogResult.Yes Then
                 ' The old copy is deleted first because File.Copy without overwrite throws when
                 ' the target exists.
-                IO.File.Delete(My.Application.Info.DirectoryPath & "\ArmoredCoreBackups\" & SaveName)
-                IO.File.Copy(FilePath, My.Application.Info.DirectoryPath & "\ArmoredCoreBackups\" & SaveName)
+                System.IO.File.Delete(My.Application.Info.DirectoryPath & "\ArmoredCoreBackups\" & SaveName)
+                System.IO.File.Copy(FilePath, My.Application.Info.DirectoryPath & "\ArmoredCoreBackups\" & SaveName)
             End If
         End If
         Return Nothing
@@ -152,7 +152,7 @@ Partial Public NotInheritable Class Main
             If Download.Length < 0 Then
                 Return Nothing
             End If
-            Dim InData As Reader = New Reader(Download, Endian.BigEndian, 0)
+            Dim InData As Reader = New Reader(Download, Endian.Big, 0)
             Dim b As Byte() = InData.ReadBytes
             InData.Close(True, False)
             ' The downloaded bytes go to Temp, and FilePath is pointed there, so later edits act
@@ -161,7 +161,7 @@ Partial Public NotInheritable Class Main
             b = Nothing
             Download.Flush()
             Download.Close()
-            FilePath = IO.Path.GetFullPath(Temp)
+            FilePath = System.IO.Path.GetFullPath(Temp)
         Catch ex As Exception
             ' Any failure is shown in a message box, and FilePath is then left as it was.
             Dim so = MsgBox(ex.Message, MsgBoxStyle.OkOnly)
@@ -200,7 +200,7 @@ Partial Public NotInheritable Class Main
             ' FileShare.ReadWrite lets the read share the file with other handles.
             ClosePackage()
 
-            Dim OutData As Reader = New Reader(FilePath, Endian.BigEndian, 0, FileAccess.Read, FileShare.ReadWrite)
+            Dim OutData As Reader = New Reader(FilePath, Endian.Big, 0, FileAccess.Read, FileShare.ReadWrite)
             Dim OutBytes As Byte() = OutData.ReadBytes
             OutData.Close(True, False)
 
@@ -262,7 +262,7 @@ Partial Public NotInheritable Class Main
         Try
             ' Any failure to open for exclusive read-write, including a missing file, is reported
             ' as locked.
-            Dim ff As FileStream = IO.File.Open(FILENAME, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+            Dim ff As FileStream = System.IO.File.Open(FILENAME, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
             ff.Close()
             ff.Dispose()
             ff = Nothing

@@ -39,7 +39,7 @@ Partial Public NotInheritable Class Statics
     Private Sub LoadSaveFile()
         Try
             Dim nameLength As Integer
-            Dim io As EndianIO = New EndianIO(GameData.SaveAccess.GetMain().save, EndianType.BigEndian)
+            Dim io As EndianIO = New EndianIO(Main.save, EndianType.BigEndian)
             io.Open()
             io.In.BaseStream.Position = &HEC
             nameLength = 0
@@ -54,7 +54,7 @@ Partial Public NotInheritable Class Statics
             txtCharacterName.Text = io.In.ReadAsciiString(nameLength)
             io.Close()
             ' The name is read big-endian, but the counts and stats below are read little-endian.
-            Dim r As New PackageIO.Reader(GameData.SaveAccess.GetMain().save, PackageIO.Endian.Little, 0, FileAccess.Read, FileShare.ReadWrite)
+            Dim r As New PackageIO.Reader(Main.save, PackageIO.Endian.Little, 0, FileAccess.Read, FileShare.ReadWrite)
             r.Position = &H10E
             nHP.Value = r.ReadByte
             r.Position = &H112
@@ -95,7 +95,7 @@ Partial Public NotInheritable Class Statics
             SetClampedValue(nDragon_Scrolls, CInt(r.ReadUInt32))
             r.Position = &HC8
             SetClampedValue(nOld_Hexagon_Scrolls, CInt(r.ReadUInt32))
-            Util.CheckSum(r, True, False)
+            r.Close(True, False)
             ' A save with no name and zero dark scrolls is treated as holding no character.
             If (nDark_Scrolls.Value = 0) And (txtCharacterName.Text = "") Then
                 MessageBox.Show(ResourceStrings.GetString(12992), ResourceStrings.GetString(4755), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
