@@ -87,7 +87,7 @@ Partial Public NotInheritable Class Main
         If FilePath <> Nothing Then enable = True
         AppTabs.SelectedIndex = 0
         Status = ResourceStrings.GetString(828)
-
+        LoadSlotEntries()
     End Sub
     Sub closedrive()
 
@@ -100,11 +100,11 @@ Partial Public NotInheritable Class Main
         Else
             ' Without a package loaded, this clears the slot and save lists and releases the
             ' drive.
-            GameData.SaveAccess.Current().SlotList.Items.Clear()
-            GameData.SaveAccess.Current().SlotCombo.Items.Clear()
-            GameData.SaveAccess.Current().SlotCombo.Text = ""
-            GameData.SaveAccess.Current().SaveCombo.Items.Clear()
-            GameData.SaveAccess.Current().SaveCombo.Text = ""
+            SaveAccess.SlotList.Items.Clear()
+            SaveAccess.SlotCombo.Items.Clear()
+            SaveAccess.SlotCombo.Text = ""
+            SaveAccess.SaveCombo.Items.Clear()
+            SaveAccess.SaveCombo.Text = ""
             If SelectedDrive IsNot Nothing Then
                 SelectedDrive.Close()
             End If
@@ -119,7 +119,7 @@ Partial Public NotInheritable Class Main
         Dim file As Byte() = SaveCPUKey()
         ' File.Create empties any existing key file, so a shorter key cannot leave old bytes
         ' behind when it is reopened for writing.
-        IO.File.Create(Path.Combine(Application.StartupPath, ResourceStrings.GetString(6934))).Close()
+        System.IO.File.Create(Path.Combine(Application.StartupPath, ResourceStrings.GetString(6934))).Close()
         KeyVaultPath = Path.Combine(Application.StartupPath, ResourceStrings.GetString(6934))
         Dim init As System.IO.BinaryWriter = New System.IO.BinaryWriter(System.IO.File.Open(KeyVaultPath, FileMode.Open, FileAccess.Write))
         init.Write(file)
@@ -159,7 +159,7 @@ Partial Public NotInheritable Class Main
         If FilePath Is Nothing Then
             Return
         End If
-        SaveName = CStr(ReadSaveName(FilePath))
+        SaveName = CStr(FunctionGetFileName(Path.GetFileName(FilePath)))
         Refresh()
         Log = New LogRecord()
         ' The stream is opened for read and write so the package can be changed in place.
@@ -234,5 +234,10 @@ Partial Public NotInheritable Class Main
         ValueBox3.Text = CStr(0)
         ValueBox4.Text = CStr(0)
         LootBox2.Text = ""
+        ListView1.Items.Clear()
+        lstSaveSlots.Items.Clear()
+        lstItems.Items.Clear()
+        ComboBox1.Items.Clear()
+        cmbSlot.Items.Clear()
     End Sub
 End Class
