@@ -171,20 +171,23 @@ Partial Public NotInheritable Class Main
     End Function
     Public Function Upload(ByVal strServer As String, ByVal strFileLocation As String, ByVal strFilename As String, ByVal strUsername As String, ByVal strPassword As String) As MemoryStream
         Try
-            Dim objFTPRequest As FtpWebRequest = System.Net.WebRequest.Create(strServer & strFileLocation & strFilename)
+            Dim objFTPRequest As FtpWebRequest = System.Net.WebRequest.Create(strServer & strFileLocation)
             objFTPRequest.Credentials = New System.Net.NetworkCredential(strUsername, strPassword)
             objFTPRequest.UsePassive = (False)
             objFTPRequest.UseBinary = (True)
             objFTPRequest.Proxy = Nothing
-            ' A directory is first made at the full file URL; a failure here raises a
-            ' WebException, which skips the upload.
+            ' The file's folder is made first; when it exists already the server refuses, and the
+            ' upload goes on.
             objFTPRequest.Method = System.Net.WebRequestMethods.Ftp.MakeDirectory
             If FTPadress.Contains("127.0.0.1") Then
                 objFTPRequest.KeepAlive = False
             End If
 
-            Dim objFTPResponse As FtpWebResponse = objFTPRequest.GetResponse
-            objFTPResponse.Close()
+            Try
+                Dim objFTPResponse As FtpWebResponse = objFTPRequest.GetResponse
+                objFTPResponse.Close()
+            Catch ex As Net.WebException
+            End Try
 
             Dim objFTPRequest2 As FtpWebRequest = System.Net.WebRequest.Create(strServer & strFileLocation & strFilename)
             objFTPRequest2.Credentials = New System.Net.NetworkCredential(strUsername, strPassword)
