@@ -133,10 +133,10 @@ Namespace X360.STFS
             source.Stream.Position = 0
             source.Stream.Read(data, 0, data.Length)
             Dim target = _package.IO.Stream
-            If data.Length > (Size + &HFFF) \ &H1000 * &H1000 Then Offset = target.Length
+            If data.Length > ((Size + &HFFF) \ &H1000) * &H1000 Then Offset = target.Length
             target.Position = Offset
             target.Write(data, 0, data.Length)
-            target.SetLength((Math.Max(target.Length, Offset + data.Length) + &HFFF) \ &H1000 * &H1000)
+            target.SetLength(((Math.Max(target.Length, Offset + data.Length) + &HFFF) \ &H1000) * &H1000)
             Size = data.Length
             Dim field = BitConverter.GetBytes(CUInt(Offset)).Concat(BitConverter.GetBytes(CUInt(Size))).ToArray()
             Array.Reverse(field, 0, 4)
