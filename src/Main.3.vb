@@ -74,6 +74,7 @@ Partial Public Class Main
             Status = ResourceStrings.GetString(828)
             enable = True
             delayedreboot(RebootDelay())
+            Exit Sub
         ElseIf driveon = True Then
             Application.DoEvents()
             ClosePackage()
@@ -98,9 +99,9 @@ Partial Public Class Main
             Status = ResourceStrings.GetString(828)
             enable = True
             delayedreboot(RebootDelay())
+            Exit Sub
         End If
-        ' This finish is reached on every path, including when neither FTP nor a drive is the
-        ' target.
+        ' This finish is reached only when neither FTP nor a drive is the target.
         Refresh()
         Status = ResourceStrings.GetString(7745)
         ReadOnlyOff(FirstActionControl(), True)
@@ -121,8 +122,8 @@ Partial Public Class Main
             Exit Sub
         End If
         Application.DoEvents()
-        ' The action controls are locked here and only unlocked again by the worker's finishing
-        ' steps.
+        ' The action controls are locked here and unlocked again by the worker's finishing steps,
+        ' or here when writing or replacing fails.
         ReadOnlyOff(FirstActionControl(), False)
         ReadOnlyOff(SecondActionControl(), False)
         Application.DoEvents()
@@ -166,7 +167,11 @@ Partial Public Class Main
                     Y.Close(True, True)
                 Next
             Catch ex As Exception
-                End
+                MessageBox.Show(ex.Message)
+                ReadOnlyOff(FirstActionControl(), True)
+                ReadOnlyOff(SecondActionControl(), True)
+                enable = True
+                Exit Sub
             End Try
         End If
         Status = ResourceStrings.GetString(8261)
@@ -177,6 +182,9 @@ Partial Public Class Main
         If Not Me.LocalEntry.Replace(lxm) Then
             Dim tru = MessageBox.Show(ResourceStrings.GetString(8316), ResourceStrings.GetString(8361))
             lxm.Close()
+            ReadOnlyOff(FirstActionControl(), True)
+            ReadOnlyOff(SecondActionControl(), True)
+            enable = True
             Exit Sub
         End If
         lxm.Close()

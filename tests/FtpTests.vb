@@ -88,7 +88,7 @@ Public Class FtpTests
         m.SaveName = "SAVE1"
         m.Username = "anonymous"
         Dim package = m.FilePath
-        Assert.Equal(2, Save(m))
+        Assert.Equal(1, Save(m))
         m.Close()
         Assert.Equal(File.ReadAllBytes(package), File.ReadAllBytes(Path.Combine(_ftp.Root, "[2136]S[2139]P[2226]SAVE1")))
     End Sub

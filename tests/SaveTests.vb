@@ -7,6 +7,13 @@ Public Class SaveTests
     Public Sub SaveWritesHeadersReplacesTheSlotRehashesAndSigns()
         Dim m = OpenSlot()
         Dim package = m.FilePath
+        ' A header write that fails is shown, leaves the package as it was and unlocks the window.
+        Dim slotFile = m.save
+        Dim before = File.ReadAllBytes(package)
+        m.save = slotFile & ".missing"
+        Assert.Equal(1, Save(m))
+        Assert.Equal(before, File.ReadAllBytes(package))
+        m.save = slotFile
         Assert.Equal(1, Save(m))
         Assert.Equal(New Byte(16383) {}, File.ReadAllBytes(m.KeyVaultPath))
         m.Close()
@@ -29,7 +36,7 @@ Public Class SaveTests
         m.Profile = "P"
         m.SaveName = "SAVE1"
         m.driveon = True
-        Assert.Equal(2, Save(m))
+        Assert.Equal(1, Save(m))
         Dim package = m.FilePath
         m.Close()
         Assert.Equal(File.ReadAllBytes(package), File.ReadAllBytes(Path.Combine(folder.FullName, "SAVE1")))
