@@ -135,10 +135,14 @@ Partial Public NotInheritable Class Main
                 Throw New Exception(ResourceStrings.getString(7181))
             End If
             ValidatePackage()
+            If FilePath Is Nothing Then
+                Exit Sub
+            End If
             Log = New LogRecord()
             LocalSTFS = New STFSPackage(New DJsIO(New FileStream(FilePath, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite), False), Log)
             ' A package that fails to parse stops the load before the slot picker opens.
             If Not LocalSTFS.ParseSuccess Then
+                ClosePackage()
                 Throw New Exception(ResourceStrings.getString(7268))
             End If
             Dim window As New SlotSelect(LocalSTFS)

@@ -33,13 +33,17 @@ Do you wish to Continue?", "Warning", MessageBoxButtons.YesNo) = DialogResult.Ye
             If FilePath Is Nothing Then Exit Sub
             If Not File.Exists(FilePath) Then Throw New Exception("Save not Found!")
             ValidatePackage()
+            If FilePath Is Nothing Then Exit Sub
             Dim lstitem As String = SaveName
             Log = New LogRecord()
             ' The file is opened for read and write with shared access, so other handles to the
             ' same file are not locked out.
             LocalSTFS = New STFSPackage(New DJsIO(New FileStream(FilePath, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite), False), Log)
             ' A package that fails to parse stops the load before slot selection opens.
-            If Not LocalSTFS.ParseSuccess Then Throw New Exception("Specified Package is not a valid STFS package")
+            If Not LocalSTFS.ParseSuccess Then
+                ClosePackage()
+                Throw New Exception("Specified Package is not a valid STFS package")
+            End If
             Dim X As New SlotSelect(LocalSTFS)
             Dim result As DialogResult = X.ShowDialog(Me)
         End If

@@ -63,17 +63,17 @@ Public Class FtpTests
         Dim package = File.ReadAllBytes(MakePackage())
         File.WriteAllBytes(Path.Combine(_ftp.Root, "Hdd1", "P1", "Save.dat"), package)
         Dim m = NewMain()
-        Dim shown = 0
-        Assert.Throws(Of ArgumentNullException)(
-            Sub() shown = Answer(Sub() m.OpenFtpToolStripMenuItem.PerformClick(),
-                                 Sub(f)
-                                     Dim s = DirectCast(f, Form_Search)
-                                     s.txtAddress.Text = _ftp.Address
-                                     s.txtUser.Text = "anonymous"
-                                     s.txtStorage.Text = "Hdd1/"
-                                     s.txtProfile.Text = "P1"
-                                     s.btnConnect.PerformClick()
-                                 End Sub))
+        Answer(Sub() m.OpenFtpToolStripMenuItem.PerformClick(),
+               Sub(f)
+                   Dim s = DirectCast(f, Form_Search)
+                   s.txtAddress.Text = _ftp.Address
+                   s.txtUser.Text = "anonymous"
+                   s.txtStorage.Text = "Hdd1/"
+                   s.txtProfile.Text = "P1"
+                   s.btnConnect.PerformClick()
+               End Sub)
+        Assert.Null(m.FilePath)
+        Assert.Null(m.LocalSTFS)
         Assert.Equal(package, File.ReadAllBytes(m.Temp))
         m.Close()
     End Sub
