@@ -71,7 +71,7 @@ Partial Public NotInheritable Class Statics
             SetClampedValue(nDark_Scrolls, r.ReadInt16)
             r.Position = &H58
             SetClampedValue(nCharisma, CInt(r.ReadUInt32))
-            r.Position = &H58
+            r.Position = &H5C
             SetClampedValue(nIntelligence, CInt(r.ReadUInt32))
             r.Position = &H74
             SetClampedValue(nFaith, CInt(r.ReadUInt32))

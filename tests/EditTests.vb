@@ -87,13 +87,13 @@ Public Class EditTests
                Sub(f)
                    Dim s = DirectCast(f, Statics)
                    s.btnLoad.PerformClick()
-                   read = {s.nHP.Value, s.nDark_Scrolls.Value, s.nCash.Value}
+                   read = {s.nHP.Value, s.nDark_Scrolls.Value, s.nCash.Value, s.nCharisma.Value, s.nIntelligence.Value}
                    Assert.Equal("Hero", s.txtCharacterName.Text)
                    s.btnMaxAll.PerformClick()
                    Assert.Equal(999999999D, s.nCash.Value)
                    s.Close()
                End Sub)
-        Assert.Equal({40D, 792D, 5000D}, read)
+        Assert.Equal({40D, 792D, 5000D, 3D, 4D}, read)
         m.Close()
     End Sub
 End Class

@@ -13,6 +13,8 @@ Module Fixture
         Dim data(SlotLength - 1) As Byte
         Text.Encoding.ASCII.GetBytes("Hero").CopyTo(data, 236)
         data(&H10E) = 40
+        data(&H58) = 3
+        data(&H5C) = 4
         BitConverter.GetBytes(CShort(1000)).CopyTo(data, &HD6)
         BitConverter.GetBytes(5000UI).CopyTo(data, &HD8)
         Dim items = {"00A10000", "00B10000", "12345678", "00000000"}
