@@ -165,6 +165,7 @@ Partial Public NotInheritable Class Main
         ' The stream is opened for read and write so the package can be changed in place.
         LocalSTFS = New STFSPackage(New DJsIO(New FileStream(FilePath, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite), False), Log)
         If Not LocalSTFS.ParseSuccess Then
+            ClosePackage()
             Throw New Exception(ResourceStrings.GetString(7268))
         End If
         Dim selector As SlotSelect = New SlotSelect(LocalSTFS)

@@ -32,10 +32,12 @@ Partial Public NotInheritable Class Main
             tmpsavegame = Temp
 
             Log = New X360.Other.LogRecord
+            ClosePackage()
             ' The file is shared for read and write, so other handles can open the package while
             ' it is parsed.
             LocalSTFS = New STFSPackage(New DJsIO(New FileStream(FilePath, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite), False), Log)
             If Not LocalSTFS.ParseSuccess Then
+                ClosePackage()
                 Throw New Exception(LANG_INVALID_STFS)
             End If
             Dim slotsel As New SlotSelect(LocalSTFS)
@@ -189,6 +191,7 @@ Partial Public NotInheritable Class Main
                 Application.DoEvents()
                 Me.Refresh()
             Catch ex As Exception
+                Dim result As MsgBoxResult = MsgBox(ex.Message, MsgBoxStyle.Critical, LANG_ERROR)
             End Try
         End If
     End Sub

@@ -41,6 +41,9 @@ Public Class EditTests
         Next
         ' Rows past the used count only get their ID zeroed.
         Assert.Equal(6UI, BitConverter.ToUInt32(data, &H2C4))
+        ' A write that fails is shown.
+        File.Delete(m.save)
+        Assert.Equal(1, Answer(Sub() m.WriteItemsToolStripMenuItem.PerformClick()))
         m.Close()
     End Sub
 
