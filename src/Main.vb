@@ -84,6 +84,9 @@ Partial Public NotInheritable Class Main
                     Exit For
                 End If
             Next
+            If init = False AndAlso Dir(I) <> "" Then
+                Throw New Exception("Folder not found: " & Current & Dir(I))
+            End If
         Next
         Return nF
     End Function
@@ -238,6 +241,7 @@ Partial Public NotInheritable Class Main
                 Exit Do
             End If
         Loop
+        If Strings.Right(stuff, 1) <> "." Then Return stuff
         Return Strings.Left(stuff, Len(stuff) - 1)
     End Function
     Private Function ReplaceText(ByVal Input As String) As String

@@ -13,6 +13,7 @@ Public Class RuleTests
         Assert.Null(m.FileFromPath("Content\P1\MISSING"))
         Assert.ThrowsAny(Of Exception)(Function() m.FileFromPath("Content\Nope\SAVE"))
         Assert.ThrowsAny(Of Exception)(Function() m.FolderFromPath("Nope\P1"))
+        Assert.ThrowsAny(Of Exception)(Function() m.FolderFromPath("Content\Nope"))
         Assert.Equal("Content", m.FolderFromPath("Content\").Name)
         Assert.Equal("P1", m.FolderFromPath("Content\P1").Name)
         m.Close()
