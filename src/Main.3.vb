@@ -188,7 +188,7 @@ Partial Public Class Main
             Exit Sub
         End If
         lxm.Close()
-        SlaveThread = New Threading.Thread(AddressOf ProcessSaveWorker)
+        SlaveThread = New Threading.Thread(Sub() Invoke(New MethodInvoker(AddressOf ProcessSaveWorker)))
         SlaveThread.Priority = Threading.ThreadPriority.Normal
         SlaveThread.Start()
     End Sub

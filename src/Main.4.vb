@@ -82,7 +82,9 @@ Partial Public NotInheritable Class Main
             ' Saving needs both a parsed package and a selected entry.
             If LocalSTFS Is Nothing Then Exit Sub
             If LocalEntry Is Nothing Then Exit Sub
-            SlaveThread = New Threading.Thread(AddressOf WriteSaveEntries)
+            ' The save changes the window's controls, so the thread runs it on the window's own
+            ' thread.
+            SlaveThread = New Threading.Thread(Sub() Invoke(New MethodInvoker(AddressOf WriteSaveEntries)))
 
             SlaveThread.Priority = Threading.ThreadPriority.Normal
             SlaveThread.Start()
