@@ -17,8 +17,8 @@ Partial Public Class Main
 #End Region
 
     ''' <summary>
-    ''' Runs on SlaveThread. It refreshes the entry's trailing MD5, re-signs the package, then sends
-    ''' it over FTP or to the attached drive.
+    ''' Runs on the window's thread, handed there by SlaveThread. It refreshes the entry's trailing
+    ''' MD5, re-signs the package, then sends it over FTP or to the attached drive.
     ''' </summary>
     Private Sub ProcessSaveWorker()
         LocalSTFS.CloseIO()
