@@ -18,7 +18,7 @@ Partial Public NotInheritable Class Main
         Dim files() As String = DirectCast(e.Data.GetData(DataFormats.FileDrop), String())
         ' Only one dropped file is handled at a time.
         If files.Count > 1 Then
-            Dim result As MsgBoxResult = MsgBox(LANG_ONE_FILE_AT_ONCE, MsgBoxStyle.Critical, LANG_ERROR)
+            MsgBox(LANG_ONE_FILE_AT_ONCE, MsgBoxStyle.Critical, LANG_ERROR)
         Else
             FilePath = files(0)
             If Not FileIO.FileSystem.FileExists(FilePath) Then
@@ -28,9 +28,6 @@ Partial Public NotInheritable Class Main
             If FilePath = "" Then Exit Sub
 
             SaveName = Path.GetFileNameWithoutExtension(FilePath)
-            Dim tmpsavegame As String
-            tmpsavegame = Temp
-
             Log = New X360.Other.LogRecord
             ClosePackage()
             ' The file is shared for read and write, so other handles can open the package while
@@ -40,8 +37,8 @@ Partial Public NotInheritable Class Main
                 ClosePackage()
                 Throw New Exception(LANG_INVALID_STFS)
             End If
-            Dim slotsel As New SlotSelect(LocalSTFS)
-            Dim dialog As DialogResult = slotsel.ShowDialog(Me)
+            Dim selector As New SlotSelect(LocalSTFS)
+            selector.ShowDialog(Me)
 
         End If
     End Sub
@@ -120,7 +117,7 @@ Partial Public NotInheritable Class Main
         'SlotSelect loads a smaller interface to allow the
         'selection of what slot the save the user wants is 
         Dim dialog As SlotSelect = New SlotSelect(LocalSTFS)
-        Dim result As DialogResult = dialog.ShowDialog(Me)
+        dialog.ShowDialog(Me)
     End Sub
 
     Private Sub OnReloadDriveClicked(sender As System.Object, e As System.EventArgs)
@@ -132,15 +129,15 @@ Partial Public NotInheritable Class Main
     End Sub
 
     Private Sub OnOpenLinkClicked(sender As System.Object, e As System.EventArgs)
-        Dim proc As Process = System.Diagnostics.Process.Start("https://www.example/")
+        System.Diagnostics.Process.Start("https://www.example/")
     End Sub
 
     Private Sub OnOpenForumClicked(sender As System.Object, e As System.EventArgs)
-        Dim proc As Process = System.Diagnostics.Process.Start("https://forum.example/")
+        System.Diagnostics.Process.Start("https://forum.example/")
     End Sub
 
     Private Sub OnAboutClicked(sender As System.Object, e As System.EventArgs)
-        Dim result As DialogResult = System.Windows.Forms.MessageBox.Show(Language.Language.msgbox_stopsave, Language.Language.msgbox_stopsave, MessageBoxButtons.OK, MessageBoxIcon.Information)
+        System.Windows.Forms.MessageBox.Show(Language.Language.msgbox_stopsave, Language.Language.msgbox_stopsave, MessageBoxButtons.OK, MessageBoxIcon.Information)
     End Sub
 
     Private Sub OnWriteItemsClicked(sender As System.Object, e As System.EventArgs)
@@ -193,7 +190,7 @@ Partial Public NotInheritable Class Main
                 Application.DoEvents()
                 Me.Refresh()
             Catch ex As Exception
-                Dim result As MsgBoxResult = MsgBox(ex.Message, MsgBoxStyle.Critical, LANG_ERROR)
+                MsgBox(ex.Message, MsgBoxStyle.Critical, LANG_ERROR)
             End Try
         End If
     End Sub
@@ -225,12 +222,12 @@ Partial Public NotInheritable Class Main
         ' When cbArmor is checked, the missing item list check is skipped.
         If cbArmor.Checked Then
         ElseIf ItemListLocation = "" Then
-            Dim result As DialogResult = MessageBox.Show("Fail to find the asset item list" & Environment.NewLine & "Please load a save file first", "Items.har", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            MessageBox.Show("Fail to find the asset item list" & Environment.NewLine & "Please load a save file first", "Items.har", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
         End If
 
         If cbAshes.SelectedIndex = -1 Then
-            Dim result As DialogResult = MessageBox.Show("Fail to read asset list correctly" & Environment.NewLine & "Please load a save file first", "Failed to Parse List", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            MessageBox.Show("Fail to read asset list correctly" & Environment.NewLine & "Please load a save file first", "Failed to Parse List", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
         End If
 

@@ -115,7 +115,7 @@ Partial Public NotInheritable Class Main
         Application.DoEvents()
         MessageBox.Show(Me, ResourceStrings.getString(10804))
         Application.DoEvents()
-        Dim result As DialogResult = SaveAccess.ShowDialog()
+        SaveAccess.ShowDialog()
         ' Loading happens only when driveon is set. Otherwise the method just shows the final
         ' message.
         If driveon Then

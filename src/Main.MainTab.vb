@@ -27,14 +27,13 @@ Do you wish to Continue?", "Warning", MessageBoxButtons.YesNo) = DialogResult.Ye
             Application.DoEvents()
             Me.Text = ""
             Application.DoEvents()
-            Dim mem As MemoryStream = Download(FTPadress, "" & Storage & "" & Profile & "/Save.dat", SaveName, Username, Password)
+            Download(FTPadress, "" & Storage & "" & Profile & "/Save.dat", SaveName, Username, Password)
             Application.DoEvents()
             ' Loading goes on only once FilePath is set, otherwise it returns without an error.
             If FilePath Is Nothing Then Exit Sub
             If Not File.Exists(FilePath) Then Throw New Exception("Save not Found!")
             ValidatePackage()
             If FilePath Is Nothing Then Exit Sub
-            Dim lstitem As String = SaveName
             Log = New LogRecord()
             ' The file is opened for read and write with shared access, so other handles to the
             ' same file are not locked out.
@@ -44,8 +43,8 @@ Do you wish to Continue?", "Warning", MessageBoxButtons.YesNo) = DialogResult.Ye
                 ClosePackage()
                 Throw New Exception("Specified Package is not a valid STFS package")
             End If
-            Dim X As New SlotSelect(LocalSTFS)
-            Dim result As DialogResult = X.ShowDialog(Me)
+            Dim selector As New SlotSelect(LocalSTFS)
+            selector.ShowDialog(Me)
         End If
         Application.DoEvents()
         Me.Text = ""
@@ -55,7 +54,7 @@ Do you wish to Continue?", "Warning", MessageBoxButtons.YesNo) = DialogResult.Ye
     End Sub
     Private Sub OnShowDialogClick(ByVal sender As Object, ByVal e As EventArgs)
         If FilePath Is Nothing Then Exit Sub
-        Dim X As DialogResult = Statics.ShowDialog()
+        Statics.ShowDialog()
     End Sub
     Private Sub OnSelectionChanged(ByVal sender As Object, ByVal e As EventArgs)
         ' Only the first selected row is reset, even when several rows are selected.
@@ -99,7 +98,7 @@ Do you wish to Continue?", "Warning", MessageBoxButtons.YesNo) = DialogResult.Ye
         End If
     End Sub
     Private Sub OnAboutClick(ByVal sender As Object, ByVal e As EventArgs)
-        Dim X As DialogResult = Form_Infobox.ShowDialog()
+        Form_Infobox.ShowDialog()
     End Sub
     Private Sub OnHelpClick(ByVal sender As Object, ByVal e As EventArgs)
         MessageBox.Show("")

@@ -50,7 +50,7 @@ Partial Public NotInheritable Class Main
         Try
             ' Any previously open package IO is released before the file is reopened; a failure
             ' here, including no package yet, is ignored.
-            Dim fe As Boolean = LocalSTFS.CloseIO()
+            LocalSTFS.CloseIO()
         Catch ex As Exception
         End Try
         LocalSTFS = New STFSPackage(FilePath, Nothing)
@@ -159,7 +159,7 @@ Partial Public NotInheritable Class Main
         If FilePath Is Nothing Then
             Return
         End If
-        SaveName = CStr(FunctionGetFileName(Path.GetFileName(FilePath)))
+        SaveName = FunctionGetFileName(Path.GetFileName(FilePath))
         Refresh()
         Log = New LogRecord()
         ' The stream is opened for read and write so the package can be changed in place.
@@ -230,10 +230,10 @@ Partial Public NotInheritable Class Main
 
     Private Sub ClearFields()
         ItemListBox.Items.Clear()
-        ValueBox1.Text = CStr(0)
-        ValueBox2.Text = CStr(0)
-        ValueBox3.Text = CStr(0)
-        ValueBox4.Text = CStr(0)
+        ValueBox1.Text = "0"
+        ValueBox2.Text = "0"
+        ValueBox3.Text = "0"
+        ValueBox4.Text = "0"
         LootBox2.Text = ""
         ListView1.Items.Clear()
         lstSaveSlots.Items.Clear()

@@ -42,7 +42,7 @@ Partial Public Class Main
         easy2.Close(True, True)
         ' The entry is written back at the same address it was read from, so the package layout
         ' stays the same.
-        Dim doit = easysave.WriteEntryBackIn(tmphash, LocalEntry)
+        easysave.WriteEntryBackIn(tmphash, LocalEntry)
         easysave.Close()
         ' The package is reopened after the raw write so that re-signing covers the updated entry
         ' data.
@@ -53,7 +53,7 @@ Partial Public Class Main
         ' transfer.
         If crt.Valid Then
             Application.DoEvents()
-            Dim open As Boolean = LocalSTFS.Resign(crt)
+            LocalSTFS.Resign(crt)
         Else
             Throw New Exception(ResourceStrings.GetString(7591))
         End If
@@ -64,7 +64,7 @@ Partial Public Class Main
             Application.DoEvents()
             Status = ReplaceText(ResourceStrings.GetString(7702))
             Application.DoEvents()
-            Dim vds As MemoryStream = Upload(FTPadress, ResourceStrings.GetString(2136) & Storage & ResourceStrings.GetString(2139) & Profile & ResourceStrings.GetString(2226), SaveName, Username, Password)
+            Upload(FTPadress, ResourceStrings.GetString(2136) & Storage & ResourceStrings.GetString(2139) & Profile & ResourceStrings.GetString(2226), SaveName, Username, Password)
             Application.DoEvents() : Refresh()
             Application.DoEvents()
             Status = ResourceStrings.GetString(7745)
@@ -86,7 +86,7 @@ Partial Public Class Main
             Dim toremove As CLKsFATXLib.Folder = FolderFromPath(ResourceStrings.GetString(1150) & Profile & ResourceStrings.GetString(1177))
             Status = ResourceStrings.GetString(7856)
             Application.DoEvents()
-            Dim WritingSave As CLKsFATXLib.Structs.WriteResult = toremove.CreateNewFile(Me.FilePath)
+            toremove.CreateNewFile(Me.FilePath)
             Dim bunbreak As CLKsFATXLib.Folder = FolderFromPath(ResourceStrings.GetString(1150) & Profile & ResourceStrings.GetString(1177))
             Application.DoEvents()
             bunbreak.GetFile(Path.GetFileName(FilePath)).Rename(SaveName)
@@ -106,7 +106,7 @@ Partial Public Class Main
         Status = ResourceStrings.GetString(7745)
         ReadOnlyOff(FirstActionControl(), True)
         ReadOnlyOff(SecondActionControl(), True)
-        Dim tyhj = MessageBox.Show(ResourceStrings.GetString(7980), ResourceStrings.GetString(7847), MessageBoxButtons.OK, MessageBoxIcon.Information)
+        MessageBox.Show(ResourceStrings.GetString(7980), ResourceStrings.GetString(7847), MessageBoxButtons.OK, MessageBoxIcon.Information)
         Status = ResourceStrings.GetString(828)
         enable = True
         delayedreboot(RebootDelay())
@@ -180,7 +180,7 @@ Partial Public Class Main
         Dim lxm As DJsIO = New DJsIO(fx, True)
         ' If replacing the entry fails, the worker is never started.
         If Not Me.LocalEntry.Replace(lxm) Then
-            Dim tru = MessageBox.Show(ResourceStrings.GetString(8316), ResourceStrings.GetString(8361))
+            MessageBox.Show(ResourceStrings.GetString(8316), ResourceStrings.GetString(8361))
             lxm.Close()
             ReadOnlyOff(FirstActionControl(), True)
             ReadOnlyOff(SecondActionControl(), True)

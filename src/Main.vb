@@ -98,12 +98,9 @@ Partial Public NotInheritable Class Main
         ' A backup is kept per SaveName; an existing one is replaced only if the user answers Yes.
         If Not System.IO.File.Exists(My.Application.Info.DirectoryPath & "\ArmoredCoreBackups\" & SaveName) Then
             System.IO.File.Copy(FilePath, My.Application.Info.DirectoryPath & "\ArmoredCoreBackups\" & SaveName)
-            Dim so As New DialogResult
-            so = MessageBox.Show("A Directory was Created For Backup Files." & vbNewLine & "Press yes to continue" & vbNewLine & "(Don't Forget To Backup Your Files)", "Backup Dir Created")
+            MessageBox.Show("A Directory was Created For Backup Files." & vbNewLine & "Press yes to continue" & vbNewLine & "(Don't Forget To Backup Your Files)", "Backup Dir Created")
         Else
-            Dim restoreResult As New DialogResult
-            restoreResult = MessageBox.Show("Next perform a backup?", "Backup?", MessageBoxButtons.YesNo)
-            If restoreResult = Windows.Forms.DialogResult.Yes Then
+            If MessageBox.Show("Next perform a backup?", "Backup?", MessageBoxButtons.YesNo) = Windows.Forms.DialogResult.Yes Then
                 ' The old copy is deleted first because File.Copy without overwrite throws when
                 ' the target exists.
                 System.IO.File.Delete(My.Application.Info.DirectoryPath & "\ArmoredCoreBackups\" & SaveName)
@@ -167,7 +164,7 @@ Partial Public NotInheritable Class Main
             FilePath = System.IO.Path.GetFullPath(Temp)
         Catch ex As Exception
             ' Any failure is shown in a message box, and FilePath is then left as it was.
-            Dim so = MsgBox(ex.Message, MsgBoxStyle.OkOnly)
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly)
             Download = Nothing
         End Try
         Return Nothing
@@ -225,12 +222,12 @@ Partial Public NotInheritable Class Main
 
             objFTPResponse2.Close()
         Catch ex As Net.WebException
-            Dim so = MsgBox(ex.Message, MsgBoxStyle.OkOnly)
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly)
             Upload = Nothing
         End Try
         Return Nothing
     End Function
-    Public Function FunctionGetFileName(ByVal Path As String)
+    Public Function FunctionGetFileName(ByVal Path As String) As String
         Dim startPoint As Integer
         Dim stuff As String = Nothing
         ' Grows the prefix until it ends in a dot, then drops the dot, so "SAVE.DAT" gives "SAVE".
@@ -271,8 +268,6 @@ Partial Public NotInheritable Class Main
             ' as locked.
             Dim ff As FileStream = System.IO.File.Open(FILENAME, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
             ff.Close()
-            ff.Dispose()
-            ff = Nothing
             IsFileLocked = False
         Catch ex As Exception
             IsFileLocked = True

@@ -103,7 +103,7 @@ Partial Public NotInheritable Class Statics
             End If
         Catch ex As Exception
             ' Any failure during the load is only reported, and the window stays open.
-            Dim result As DialogResult = MessageBox.Show(ex.Message)
+            MessageBox.Show(ex.Message)
         End Try
     End Sub
 End Class
