@@ -46,7 +46,7 @@ Partial Public NotInheritable Class Main
         End Set
     End Property
     Sub Parse()
-        Dim main As FileEntry = Nothing
+        Dim match As FileEntry = Nothing
         Try
             ' Any previously open package IO is released before the file is reopened; a failure
             ' here, including no package yet, is ignored.
@@ -58,31 +58,31 @@ Partial Public NotInheritable Class Main
         For Each entry As FileEntry In LocalSTFS.GetFileListing(LocalSTFS.RootDirectory.GetSubFolders())
             ' The first entry in the subfolders whose name equals the chosen slot is used.
             If slot = entry.Name Then
-                main = entry
+                match = entry
                 Exit For
             End If
         Next
 
-        LocalEntry = main
+        LocalEntry = match
         ' If no entry matches the slot, this throws and LocalEntry stays Nothing.
         If LocalEntry Is Nothing Then Throw New Exception(ResourceStrings.GetString(6867))
 
         LocalEntry.Extract(save)
-        Dim level As class1.EndianIO = New class1.EndianIO(save, class1.EndianType.BigEndian)
-        Dim yo As Integer
-        level.Open()
+        Dim reader As class1.EndianIO = New class1.EndianIO(save, class1.EndianType.BigEndian)
+        Dim nameLength As Integer
+        reader.Open()
         ' The character name starts at byte 236 of the extracted slot file.
-        level.In.BaseStream.Position = 236
-        yo = 0
+        reader.In.BaseStream.Position = 236
+        nameLength = 0
         ' Counts bytes up to the first zero byte, so the name's length is known before it is read;
         ' the terminating zero is not counted.
-        While level.In.ReadByte() <> &H0
-            yo = yo + 1
+        While reader.In.ReadByte() <> &H0
+            nameLength = nameLength + 1
         End While
         ' Rewinds to the start of the name so ReadAsciiString reads exactly the counted bytes.
-        level.In.BaseStream.Position = 236
-        charactername = level.In.ReadAsciiString(yo)
-        level.Close()
+        reader.In.BaseStream.Position = 236
+        charactername = reader.In.ReadAsciiString(nameLength)
+        reader.Close()
         LootBox2.Text = LocalEntry.Name & ResourceStrings.GetString(6916) & charactername & ResourceStrings.GetString(6929)
         If FilePath <> Nothing Then enable = True
         AppTabs.SelectedIndex = 0
@@ -116,14 +116,14 @@ Partial Public NotInheritable Class Main
     End Sub
 
     Sub ExtractKeyVault()
-        Dim file As Byte() = SaveCPUKey()
+        Dim key As Byte() = SaveCPUKey()
         ' File.Create empties any existing key file, so a shorter key cannot leave old bytes
         ' behind when it is reopened for writing.
         System.IO.File.Create(Path.Combine(Application.StartupPath, ResourceStrings.GetString(6934))).Close()
         KeyVaultPath = Path.Combine(Application.StartupPath, ResourceStrings.GetString(6934))
-        Dim init As System.IO.BinaryWriter = New System.IO.BinaryWriter(System.IO.File.Open(KeyVaultPath, FileMode.Open, FileAccess.Write))
-        init.Write(file)
-        init.Close()
+        Dim writer As System.IO.BinaryWriter = New System.IO.BinaryWriter(System.IO.File.Open(KeyVaultPath, FileMode.Open, FileAccess.Write))
+        writer.Write(key)
+        writer.Close()
 
     End Sub
 
@@ -159,7 +159,7 @@ Partial Public NotInheritable Class Main
         If FilePath Is Nothing Then
             Return
         End If
-        SaveName = FunctionGetFileName(Path.GetFileName(FilePath))
+        SaveName = GetNameBeforeDot(Path.GetFileName(FilePath))
         Refresh()
         Log = New LogRecord()
         ' The stream is opened for read and write so the package can be changed in place.

@@ -17,81 +17,81 @@ Partial Public NotInheritable Class Main
     Public SaveName As String
     'FileIO
     Public Function FileFromPath(ByVal Path As String) As CLKsFATXLib.File
-        Dim nF As Folder = Nothing
+        Dim currentFolder As Folder = Nothing
         Dim Current = ""
-        Dim Dir = Path.Split("\"c)
-        For Each I In SelectedDrive.Folders
-            If I.Name.ToLower = Dir(0).ToLower Then
-                nF = I
-                Current &= I.Name
+        Dim parts = Path.Split("\"c)
+        For Each root In SelectedDrive.Folders
+            If root.Name.ToLower = parts(0).ToLower Then
+                currentFolder = root
+                Current &= root.Name
                 Exit For
             End If
         Next
-        If IsNothing(nF) Then
-            Throw New Exception("Folder was not found: " & Dir(0))
+        If IsNothing(currentFolder) Then
+            Throw New Exception("Folder was not found: " & parts(0))
         End If
-        For I = 1 To Dir.Length - 2
-            Dim init As Boolean = False
-            For Each F In nF.Folders
-                If F.Name.ToLower = Dir(I).ToLower Then
-                    init = True
-                    nF = F
+        For I = 1 To parts.Length - 2
+            Dim found As Boolean = False
+            For Each F In currentFolder.Folders
+                If F.Name.ToLower = parts(I).ToLower Then
+                    found = True
+                    currentFolder = F
                     Current &= F.Name
                     Exit For
                 End If
             Next
-            If init = False Then
+            If found = False Then
                 ' A missing folder throws, while a missing file in the last folder returns
                 ' Nothing.
-                Throw New Exception("Folder not found: " & Current & Dir(I))
+                Throw New Exception("Folder not found: " & Current & parts(I))
             End If
         Next
-        For Each F In nF.Files
-            If F.Name.ToLower = Dir(Dir.Length - 1).ToLower Then
+        For Each F In currentFolder.Files
+            If F.Name.ToLower = parts(parts.Length - 1).ToLower Then
                 Return F
             End If
         Next
         Return Nothing
     End Function
     Public Function FolderFromPath(ByVal Path As String) As CLKsFATXLib.Folder
-        Dim nF As Folder = Nothing
+        Dim currentFolder As Folder = Nothing
         Dim Current = ""
-        Dim Dir = Path.Split("\"c)
-        For Each I In SelectedDrive.Folders
-            If I.Name.ToLower = Dir(0).ToLower Then
-                nF = I
-                Current &= I.Name
+        Dim parts = Path.Split("\"c)
+        For Each root In SelectedDrive.Folders
+            If root.Name.ToLower = parts(0).ToLower Then
+                currentFolder = root
+                Current &= root.Name
                 Exit For
             End If
         Next
-        If IsNothing(nF) Then
-            Throw New Exception("Folder was not found: " & Dir(0))
+        If IsNothing(currentFolder) Then
+            Throw New Exception("Folder was not found: " & parts(0))
         End If
         ' A trailing backslash, as in "Content\", splits into "Content" and "", so the root folder
         ' itself is returned.
-        If Dir.Length = 2 Then
-            If Dir(1) = "" Then
-                Return nF
+        If parts.Length = 2 Then
+            If parts(1) = "" Then
+                Return currentFolder
             End If
         End If
-        For I = 1 To Dir.Length - 1
-            Dim init As Boolean = False
-            For Each F In nF.Folders
-                If F.Name.ToLower = Dir(I).ToLower Then
-                    init = True
-                    nF = F
+        For I = 1 To parts.Length - 1
+            Dim found As Boolean = False
+            For Each F In currentFolder.Folders
+                If F.Name.ToLower = parts(I).ToLower Then
+                    found = True
+                    currentFolder = F
                     Current &= F.Name
                     Exit For
                 End If
             Next
-            If init = False AndAlso Dir(I) <> "" Then
-                Throw New Exception("Folder not found: " & Current & Dir(I))
+            If found = False AndAlso parts(I) <> "" Then
+                Throw New Exception("Folder not found: " & Current & parts(I))
             End If
         Next
-        Return nF
+        Return currentFolder
     End Function
     'Backup
-    Public Function backupfunction() As String
+    Public Function BackupSave() As String
         If Not Directory.Exists(My.Application.Info.DirectoryPath & "\ArmoredCoreBackups") Then
             My.Computer.FileSystem.CreateDirectory(My.Application.Info.DirectoryPath & "\ArmoredCoreBackups")
         End If
@@ -227,36 +227,36 @@ Partial Public NotInheritable Class Main
         End Try
         Return Nothing
     End Function
-    Public Function FunctionGetFileName(ByVal Path As String) As String
-        Dim startPoint As Integer
-        Dim stuff As String = Nothing
+    Public Function GetNameBeforeDot(ByVal Path As String) As String
+        Dim length As Integer
+        Dim prefix As String = Nothing
         ' Grows the prefix until it ends in a dot, then drops the dot, so "SAVE.DAT" gives "SAVE".
-        Do Until (Strings.Right(stuff, 1) = ".")
-            startPoint += 1
-            stuff = Strings.Left(Path, startPoint)
-            If (startPoint = Len(Path)) Then
+        Do Until (Strings.Right(prefix, 1) = ".")
+            length += 1
+            prefix = Strings.Left(Path, length)
+            If (length = Len(Path)) Then
                 Exit Do
             End If
         Loop
-        If Strings.Right(stuff, 1) <> "." Then Return stuff
-        Return Strings.Left(stuff, Len(stuff) - 1)
+        If Strings.Right(prefix, 1) <> "." Then Return prefix
+        Return Strings.Left(prefix, Len(prefix) - 1)
     End Function
     Private Function ReplaceText(ByVal Input As String) As String
         Return Input.Replace("¡", "Ñ")
     End Function
     Public Function EmptySlotCount() As Integer
-        For Each S In _entries
+        For Each entry In _entries
             ' A name made only of null characters counts as an empty slot; UsedSlotCount counts
             ' the rest.
-            If S.Name.Replace(vbNullChar, "") = "" Then
+            If entry.Name.Replace(vbNullChar, "") = "" Then
                 EmptySlotCount += 1
             End If
         Next
     End Function
     Public Function UsedSlotCount() As Integer
         Dim used = 0
-        For Each S In _entries
-            If Not S.Name.Replace(vbNullChar, "") = "" Then
+        For Each entry In _entries
+            If Not entry.Name.Replace(vbNullChar, "") = "" Then
                 used += 1
             End If
         Next
@@ -266,8 +266,8 @@ Partial Public NotInheritable Class Main
         Try
             ' Any failure to open for exclusive read-write, including a missing file, is reported
             ' as locked.
-            Dim ff As FileStream = System.IO.File.Open(FILENAME, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
-            ff.Close()
+            Dim stream As FileStream = System.IO.File.Open(FILENAME, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+            stream.Close()
             IsFileLocked = False
         Catch ex As Exception
             IsFileLocked = True
@@ -281,9 +281,9 @@ Partial Public NotInheritable Class Main
         If ID Is Nothing OrElse ID.Replace(vbNullChar, "") = "" Then
             Return Nothing
         End If
-        For Each W In _items
-            If ID.Replace(vbNullChar, "").ToLower = W.Name.Replace(vbNullChar, "").ToLower Then
-                Return W.ID
+        For Each item In _items
+            If ID.Replace(vbNullChar, "").ToLower = item.Name.Replace(vbNullChar, "").ToLower Then
+                Return item.ID
             End If
         Next
         Return Nothing
