@@ -43,14 +43,14 @@ Partial Public NotInheritable Class Main
         End If
     End Sub
 
-    Private Sub OnDragEnter(sender As Object, e As System.Windows.Forms.DragEventArgs)
+    Private Sub OnFileDragEnter(sender As Object, e As System.Windows.Forms.DragEventArgs)
         e.Effect = e.AllowedEffect
     End Sub
 #End Region
 
 
 #Region "New"
-    Private Sub OnClosed(sender As System.Object, e As System.EventArgs)
+    Private Sub OnMainClosed(sender As System.Object, e As System.EventArgs)
         FilePath = Nothing
 
         ' This is the same stop signal the Stop button sends, so a running RefreshSaveView thread
@@ -168,7 +168,7 @@ Partial Public NotInheritable Class Main
                     writer.Close(True, True)
                 Next
                 Application.DoEvents()
-                ' List rows past EntryCount only get their first four bytes zeroed, which empties
+                ' List rows past UsedSlotCount only get their first four bytes zeroed, which empties
                 ' those slots. _entries must have at least as many elements as lstItems has rows,
                 ' or indexing fails.
                 For k As Integer = UsedSlotCount() To lstItems.Items.Count - 1
@@ -218,7 +218,7 @@ Partial Public NotInheritable Class Main
     End Function
 
 
-    Private Sub OnStartSaveClicked(sender As Object, e As EventArgs)
+    Private Sub OnStartClicked(sender As Object, e As EventArgs)
         ' When cbArmor is checked, the missing item list check is skipped.
         If cbArmor.Checked Then
         ElseIf ItemListLocation = "" Then

@@ -175,18 +175,18 @@ Partial Class Main
         Me.MainMenuStrip = Me.MenuStrip1
         Me.Text = "Save Editor"
         AddHandler Me.Load, AddressOf Me.OnMainLoad
-        AddHandler Me.DragEnter, AddressOf Me.OnDragEnter
+        AddHandler Me.DragEnter, AddressOf Me.OnFileDragEnter
         AddHandler Me.DragDrop, AddressOf Me.OnFileDrop
-        AddHandler Me.FormClosed, AddressOf Me.OnClosed
-        AddHandler Me.OpenToolStripMenuItem.Click, AddressOf Me.OnReloadClick
-        AddHandler Me.OpenFtpToolStripMenuItem.Click, AddressOf Me.OnLoadClick
+        AddHandler Me.FormClosed, AddressOf Me.OnMainClosed
+        AddHandler Me.OpenToolStripMenuItem.Click, AddressOf Me.OnOpenClick
+        AddHandler Me.OpenFtpToolStripMenuItem.Click, AddressOf Me.OnOpenFromFtpClick
         AddHandler Me.OpenDriveToolStripMenuItem.Click, AddressOf Me.OpenSaveFile
         AddHandler Me.SelectSlotToolStripMenuItem.Click, AddressOf Me.OnSlotSelectClicked
         AddHandler Me.SaveFileToolStripMenuItem.Click, AddressOf Me.OnSaveClicked
         AddHandler Me.CloseToolStripMenuItem.Click, AddressOf Me.OnCloseDriveClicked
         AddHandler Me.ReloadDriveToolStripMenuItem.Click, AddressOf Me.OnReloadDriveClicked
         AddHandler Me.ExitToolStripMenuItem.Click, AddressOf Me.OnConfirmClose
-        AddHandler Me.StatsToolStripMenuItem.Click, AddressOf Me.OnShowDialogClick
+        AddHandler Me.StatsToolStripMenuItem.Click, AddressOf Me.OnStatsClick
         AddHandler Me.WriteItemsToolStripMenuItem.Click, AddressOf Me.OnWriteItemsClicked
         AddHandler Me.HelpTopicsToolStripMenuItem.Click, AddressOf Me.OnHelpClick
         AddHandler Me.AboutToolStripMenuItem.Click, AddressOf Me.OnAboutClick
@@ -194,19 +194,19 @@ Partial Class Main
         AddHandler Me.WebsiteToolStripMenuItem.Click, AddressOf Me.OnOpenLinkClicked
         AddHandler Me.ForumToolStripMenuItem.Click, AddressOf Me.OnOpenForumClicked
         AddHandler Me.LinkLabel1.LinkClicked, AddressOf Me.OnLinkClicked
-        AddHandler Me.Button10.Click, AddressOf Me.ImportSelected
-        AddHandler Me.Button12.Click, AddressOf Me.MarkSelectedForExport
-        AddHandler Me.Button15.Click, AddressOf Me.MarkSelectedForRemoval
-        AddHandler Me.Button16.Click, AddressOf Me.DeleteSelected
+        AddHandler Me.Button10.Click, AddressOf Me.ApplyToSelectedRow
+        AddHandler Me.Button12.Click, AddressOf Me.SetAmountOfAllRows
+        AddHandler Me.Button15.Click, AddressOf Me.SetDurabilityOfAllRows
+        AddHandler Me.Button16.Click, AddressOf Me.FillRowsFromItemList
         AddHandler Me.ButtonSave.Click, AddressOf Me.OnSaveClicked
         AddHandler Me.lstSaveSlots.SelectedIndexChanged, AddressOf Me.OnSelectionChanged
         AddHandler Me.ContextMenuStrip1.Opening, AddressOf Me.OnMenuOpening
-        AddHandler Me.btnReload.Click, AddressOf Me.OnItemsRefresh
+        AddHandler Me.btnReload.Click, AddressOf Me.OnClearSelectedRowsClick
         AddHandler Me.SaveToolStripMenuItem.Click, AddressOf Me.OnImportAllClick
-        AddHandler Me.UnloadSaveToolStripMenuItem.Click, AddressOf Me.OnExportClick
+        AddHandler Me.UnloadSaveToolStripMenuItem.Click, AddressOf Me.OnClearSelectionClick
         AddHandler Me.btnSave.Click, AddressOf Me.OnSaveClicked
         AddHandler Me.btnCopy.Click, AddressOf Me.OnCopyClick
-        AddHandler Me.btnStart.Click, AddressOf Me.OnStartSaveClicked
+        AddHandler Me.btnStart.Click, AddressOf Me.OnStartClicked
         Me.ResumeLayout(False)
         Me.PerformLayout()
     End Sub

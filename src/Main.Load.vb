@@ -98,18 +98,6 @@ Partial Public NotInheritable Class Main
         Return Math.Round(current * 100.0 / total, decimals)
     End Function
 
-    Private Sub ReadOnlyOff(ByVal target As Control, ByVal value As Boolean)
-        target.Enabled = value
-    End Sub
-
-    Private Function FirstActionControl() As Control
-        Return MenuStrip1
-    End Function
-
-    Private Function SecondActionControl() As Control
-        Return AppTabs
-    End Function
-
     Private Function RebootDelay() As Integer
         Return 500
     End Function
@@ -177,7 +165,7 @@ Partial Public NotInheritable Class Main
         End Property
 
         ''' <summary>Takes name, ID, amount and durability from the row's sub-items 0, 1, 2 and 4.</summary>
-        Public Sub changeType(ByVal row As ListViewItem)
+        Public Sub UpdateFromRow(ByVal row As ListViewItem)
             _name = row.SubItems(0).Text
             ItemId = row.SubItems(1).Text
             Amount = CUInt(Val(row.SubItems(2).Text))

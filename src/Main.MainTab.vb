@@ -7,7 +7,7 @@ Partial Public NotInheritable Class Main
     Inherits Form
 
 #Region "Main Tab"
-    Private Sub OnLoadClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnOpenFromFtpClick(ByVal sender As Object, ByVal e As EventArgs)
         ' Declining the prompt leaves the open package and fields as they are.
         If FilePath IsNot Nothing Then
             If MessageBox.Show("Opening another Savefile will remove the old Savefile.
@@ -49,10 +49,10 @@ Do you wish to Continue?", "Warning", MessageBoxButtons.YesNo) = DialogResult.Ye
         Application.DoEvents()
         Me.Text = ""
     End Sub
-    Private Sub OnReloadClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnOpenClick(ByVal sender As Object, ByVal e As EventArgs)
         OpenPackage()
     End Sub
-    Private Sub OnShowDialogClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnStatsClick(ByVal sender As Object, ByVal e As EventArgs)
         If FilePath Is Nothing Then Exit Sub
         Statics.ShowDialog()
     End Sub
@@ -64,12 +64,12 @@ Do you wish to Continue?", "Warning", MessageBoxButtons.YesNo) = DialogResult.Ye
         lstSaveSlots.SelectedItems(0).SubItems(2).Text = ""
         ' Sub-item 3 is never cleared, so that column keeps its old text.
         lstSaveSlots.SelectedItems(0).SubItems(4).Text = ""
-        _entries(lstSaveSlots.SelectedItems(0).Index).changeType(lstSaveSlots.SelectedItems(0))
+        _entries(lstSaveSlots.SelectedItems(0).Index).UpdateFromRow(lstSaveSlots.SelectedItems(0))
         lblGetChrName.Text = UsedSlotCount().ToString()
         lblGetChrLvl.Text = lstSaveSlots.SelectedItems.Count.ToString()
         lblGetChrT.Text = EmptySlotCount().ToString()
     End Sub
-    Private Sub OnItemsRefresh(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnClearSelectedRowsClick(ByVal sender As Object, ByVal e As EventArgs)
         If lstSaveSlots.SelectedItems.Count = 0 Then Return
         ' The counts are refreshed after each row, so the labels stay current while the loop runs.
         For Each item As ListViewItem In lstSaveSlots.SelectedItems
@@ -77,7 +77,7 @@ Do you wish to Continue?", "Warning", MessageBoxButtons.YesNo) = DialogResult.Ye
             item.SubItems(1).Text = ""
             item.SubItems(2).Text = ""
             item.SubItems(4).Text = ""
-            _entries(item.Index).changeType(item)
+            _entries(item.Index).UpdateFromRow(item)
             lblGetChrName.Text = UsedSlotCount().ToString()
             lblGetChrLvl.Text = lstSaveSlots.SelectedItems.Count.ToString()
             lblGetChrT.Text = EmptySlotCount().ToString()
@@ -121,16 +121,16 @@ Do you wish to Continue?", "Warning", MessageBoxButtons.YesNo) = DialogResult.Ye
                 ' Rows whose item name ends in "(Changed)" after trimming are skipped, so an item
                 ' is not imported twice.
                 If Not _items(item.Index).Name.Trim().EndsWith("(Changed)") Then
-                    Dim chgd As String = FindItemId(_items(item.Index).Name)
+                    Dim itemId As String = FindItemId(_items(item.Index).Name)
                     item.SubItems(0).Text = _items(item.Index).Name
-                    item.SubItems(1).Text = chgd
+                    item.SubItems(1).Text = itemId
                     If txtValue.Text = "" Then
                         item.SubItems(2).Text = ""
                     Else
                         item.SubItems(2).Text = txtValue.Text
                     End If
                     item.SubItems(4).Text = txtInfo.Text
-                    _entries(item.Index).changeType(item)
+                    _entries(item.Index).UpdateFromRow(item)
                     lblGetChrName.Text = UsedSlotCount().ToString()
                     lblGetChrLvl.Text = lstSaveSlots.SelectedItems.Count.ToString()
                     lblGetChrT.Text = EmptySlotCount().ToString()
@@ -139,7 +139,7 @@ Do you wish to Continue?", "Warning", MessageBoxButtons.YesNo) = DialogResult.Ye
             Next
         End If
     End Sub
-    Private Sub OnExportClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnClearSelectionClick(ByVal sender As Object, ByVal e As EventArgs)
         If lstSaveSlots.SelectedItems.Count > 0 Then
             ' Only the list selection is cleared; no item data changes.
             lstSaveSlots.SelectedItems.Clear()

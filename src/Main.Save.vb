@@ -23,27 +23,27 @@ Partial Public Class Main
     Private Sub ProcessSaveWorker()
         LocalSTFS.CloseIO()
         Application.DoEvents()
-        Dim easysave As ISOLib.CONPackage.Initialize = ISOLib.CONPackage.SmartOpen(Me.FilePath)
-        Dim tmphash = easysave.StreamToBytes(LocalEntry)
+        Dim rawPackage As ISOLib.CONPackage.Initialize = ISOLib.CONPackage.SmartOpen(Me.FilePath)
+        Dim entryData = rawPackage.StreamToBytes(LocalEntry)
         Dim hash() As Byte
-        Dim easy2 As New PackageIO.IO(tmphash, PackageIO.Endian.Big, 0L)
-        easy2.Seek(0L)
+        Dim entryIO As New PackageIO.IO(entryData, PackageIO.Endian.Big, 0L)
+        entryIO.Seek(0L)
         ' The entry's last 16 bytes hold an MD5 of everything before them. For a 1000-byte entry,
         ' bytes 0–983 are hashed and the digest goes at offset 984. An entry shorter than 16 bytes
         ' gives a negative count, and one longer than Int32.MaxValue makes Convert.ToInt32 throw.
-        Dim toread = Convert.ToInt32(easy2.Length - 16)
-        Dim toproc() As Byte = easy2.ReadBytes(toread)
+        Dim hashedLength = Convert.ToInt32(entryIO.Length - 16)
+        Dim hashedBytes() As Byte = entryIO.ReadBytes(hashedLength)
         Dim md5Hash As MD5CryptoServiceProvider = New MD5CryptoServiceProvider()
-        hash = md5Hash.ComputeHash(toproc)
+        hash = md5Hash.ComputeHash(hashedBytes)
         ' An MD5 digest is exactly 16 bytes, so it replaces the old checksum in place without
         ' changing the entry's length.
-        easy2.Seek(easy2.Length - 16)
-        easy2.Write(hash)
-        easy2.Close(True, True)
+        entryIO.Seek(entryIO.Length - 16)
+        entryIO.Write(hash)
+        entryIO.Close(True, True)
         ' The entry is written back at the same address it was read from, so the package layout
         ' stays the same.
-        easysave.WriteEntryBackIn(tmphash, LocalEntry)
-        easysave.Close()
+        rawPackage.WriteEntryBackIn(entryData, LocalEntry)
+        rawPackage.Close()
         ' The package is reopened after the raw write so that re-signing covers the updated entry
         ' data.
         ExtractKeyVault()
@@ -68,8 +68,8 @@ Partial Public Class Main
             Application.DoEvents() : Refresh()
             Application.DoEvents()
             Status = ResourceStrings.GetString(7745)
-            ReadOnlyOff(FirstActionControl(), True)
-            ReadOnlyOff(SecondActionControl(), True)
+            MenuStrip1.Enabled = True
+            AppTabs.Enabled = True
             MessageBox.Show(ResourceStrings.GetString(7766), ResourceStrings.GetString(7847), MessageBoxButtons.OK, MessageBoxIcon.Information)
             Status = ResourceStrings.GetString(828)
             enable = True
@@ -79,22 +79,22 @@ Partial Public Class Main
             Application.DoEvents()
             ClosePackage()
             driveon = True
-            Dim toredisk As CLKsFATXLib.Folder = FolderFromPath(ResourceStrings.GetString(1150) & Profile & ResourceStrings.GetString(1177))
+            Dim saveFolder As CLKsFATXLib.Folder = FolderFromPath(ResourceStrings.GetString(1150) & Profile & ResourceStrings.GetString(1177))
             Application.DoEvents()
-            toredisk.GetFile(SaveName).Delete()
+            saveFolder.GetFile(SaveName).Delete()
             Application.DoEvents()
-            Dim toremove As CLKsFATXLib.Folder = FolderFromPath(ResourceStrings.GetString(1150) & Profile & ResourceStrings.GetString(1177))
+            saveFolder = FolderFromPath(ResourceStrings.GetString(1150) & Profile & ResourceStrings.GetString(1177))
             Status = ResourceStrings.GetString(7856)
             Application.DoEvents()
-            toremove.CreateNewFile(Me.FilePath)
-            Dim bunbreak As CLKsFATXLib.Folder = FolderFromPath(ResourceStrings.GetString(1150) & Profile & ResourceStrings.GetString(1177))
+            saveFolder.CreateNewFile(Me.FilePath)
+            saveFolder = FolderFromPath(ResourceStrings.GetString(1150) & Profile & ResourceStrings.GetString(1177))
             Application.DoEvents()
-            bunbreak.GetFile(Path.GetFileName(FilePath)).Rename(SaveName)
+            saveFolder.GetFile(Path.GetFileName(FilePath)).Rename(SaveName)
             Application.DoEvents()
             Refresh()
             Status = ResourceStrings.GetString(7745)
-            ReadOnlyOff(FirstActionControl(), True)
-            ReadOnlyOff(SecondActionControl(), True)
+            MenuStrip1.Enabled = True
+            AppTabs.Enabled = True
             MessageBox.Show(ResourceStrings.GetString(7907), ResourceStrings.GetString(7847), MessageBoxButtons.OK, MessageBoxIcon.Information)
             Status = ResourceStrings.GetString(828)
             enable = True
@@ -104,8 +104,8 @@ Partial Public Class Main
         ' This finish is reached only when neither FTP nor a drive is the target.
         Refresh()
         Status = ResourceStrings.GetString(7745)
-        ReadOnlyOff(FirstActionControl(), True)
-        ReadOnlyOff(SecondActionControl(), True)
+        MenuStrip1.Enabled = True
+        AppTabs.Enabled = True
         MessageBox.Show(ResourceStrings.GetString(7980), ResourceStrings.GetString(7847), MessageBoxButtons.OK, MessageBoxIcon.Information)
         Status = ResourceStrings.GetString(828)
         enable = True
@@ -124,70 +124,63 @@ Partial Public Class Main
         Application.DoEvents()
         ' The action controls are locked here and unlocked again by the worker's finishing steps,
         ' or here when writing or replacing fails.
-        ReadOnlyOff(FirstActionControl(), False)
-        ReadOnlyOff(SecondActionControl(), False)
+        MenuStrip1.Enabled = False
+        AppTabs.Enabled = False
         Application.DoEvents()
         Status = ResourceStrings.GetString(8043)
         Application.DoEvents()
         If _entries.Length > 0 Then
             Try
-                Dim T As Integer = 0
                 Dim i As Integer
-                Dim X As PackageIO.IO
-                Dim xx As String
-                Dim z As Integer
-                Dim Y As PackageIO.IO
+                Dim writer As PackageIO.IO
                 ' Each header holds the name, the little-endian size, two fixed strings at +0xC,
                 ' the little-endian starting block, and a zero 32-bit word. Size and block are
                 ' little-endian even though the stream defaults to big-endian.
-                For i = T To UsedSlotCount() - 1
+                For i = 0 To UsedSlotCount() - 1
                     Status = ReplaceText(GetPercent(i + 1, _entries.Length, 0) & ResourceStrings.GetString(8072) & (i + 1) & ResourceStrings.GetString(2136) & _entries.Length & ResourceStrings.GetString(8107) & _entries(i).Path)
-                    X = New PackageIO.IO(save, PackageIO.Endian.Big, 0L, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite)
-                    X.Seek(_entries(i).HeaderAddress)
-                    X.WriteString(_entries(i).Name)
-                    X.Write(_entries(i).Size, PackageIO.Endian.Little)
-                    X.Seek(_entries(i).HeaderAddress + &HC)
-                    X.WriteString(ResourceStrings.GetString(8114))
-                    X.WriteString(ResourceStrings.GetString(8131))
-                    X.Write(_entries(i).StartingBlock, PackageIO.Endian.Little)
-                    X.Write(0UI, PackageIO.Endian.Little)
-                    X.Close()
-                    X.Close(True, True)
+                    writer = New PackageIO.IO(save, PackageIO.Endian.Big, 0L, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite)
+                    writer.Seek(_entries(i).HeaderAddress)
+                    writer.WriteString(_entries(i).Name)
+                    writer.Write(_entries(i).Size, PackageIO.Endian.Little)
+                    writer.Seek(_entries(i).HeaderAddress + &HC)
+                    writer.WriteString(ResourceStrings.GetString(8114))
+                    writer.WriteString(ResourceStrings.GetString(8131))
+                    writer.Write(_entries(i).StartingBlock, PackageIO.Endian.Little)
+                    writer.Write(0UI, PackageIO.Endian.Little)
+                    writer.Close()
+                    writer.Close(True, True)
                 Next
-                ' Slots from EntryCount up to files.Length are overwritten with placeholder text.
-                ' _entries must have at least files.Length items.
-                z = UsedSlotCount()
-                For z = z To _entries.Length - 1
-                    Status = ReplaceText(GetPercent(z + 1, _entries.Length, 0) & ResourceStrings.GetString(8072) & (z + 1) & ResourceStrings.GetString(2136) & _entries.Length & ResourceStrings.GetString(8107) & _entries(z).Path)
-                    xx = ReplaceText(ResourceStrings.GetString(8148))
-                    Y = New PackageIO.IO(save, PackageIO.Endian.Big, 0L, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite)
-                    Y.Seek(_entries(z).HeaderAddress)
-                    Y.WriteString(xx)
-                    Y.Close()
-                    Y.Close(True, True)
+                ' The slots from UsedSlotCount to the end are overwritten with placeholder text.
+                For i = UsedSlotCount() To _entries.Length - 1
+                    Status = ReplaceText(GetPercent(i + 1, _entries.Length, 0) & ResourceStrings.GetString(8072) & (i + 1) & ResourceStrings.GetString(2136) & _entries.Length & ResourceStrings.GetString(8107) & _entries(i).Path)
+                    writer = New PackageIO.IO(save, PackageIO.Endian.Big, 0L, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite)
+                    writer.Seek(_entries(i).HeaderAddress)
+                    writer.WriteString(ReplaceText(ResourceStrings.GetString(8148)))
+                    writer.Close()
+                    writer.Close(True, True)
                 Next
             Catch ex As Exception
                 MessageBox.Show(ex.Message)
-                ReadOnlyOff(FirstActionControl(), True)
-                ReadOnlyOff(SecondActionControl(), True)
+                MenuStrip1.Enabled = True
+                AppTabs.Enabled = True
                 enable = True
                 Exit Sub
             End Try
         End If
         Status = ResourceStrings.GetString(8261)
         Application.DoEvents()
-        Dim fx = File.OpenRead(Me.save)
-        Dim lxm As DJsIO = New DJsIO(fx, True)
+        Dim saveStream = File.OpenRead(Me.save)
+        Dim saveIO As DJsIO = New DJsIO(saveStream, True)
         ' If replacing the entry fails, the worker is never started.
-        If Not Me.LocalEntry.Replace(lxm) Then
+        If Not Me.LocalEntry.Replace(saveIO) Then
             MessageBox.Show(ResourceStrings.GetString(8316), ResourceStrings.GetString(8361))
-            lxm.Close()
-            ReadOnlyOff(FirstActionControl(), True)
-            ReadOnlyOff(SecondActionControl(), True)
+            saveIO.Close()
+            MenuStrip1.Enabled = True
+            AppTabs.Enabled = True
             enable = True
             Exit Sub
         End If
-        lxm.Close()
+        saveIO.Close()
         SlaveThread = New Threading.Thread(Sub() Invoke(New MethodInvoker(AddressOf ProcessSaveWorker)))
         SlaveThread.Priority = Threading.ThreadPriority.Normal
         SlaveThread.Start()
