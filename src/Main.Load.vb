@@ -98,6 +98,18 @@ Partial Public NotInheritable Class Main
         Return Math.Round(current * 100.0 / total, decimals)
     End Function
 
+    Private Sub ReadOnlyOff(ByVal target As Control, ByVal value As Boolean)
+        target.Enabled = value
+    End Sub
+
+    Private Function FirstActionControl() As Control
+        Return MenuStrip1
+    End Function
+
+    Private Function SecondActionControl() As Control
+        Return AppTabs
+    End Function
+
     Private Function RebootDelay() As Integer
         Return 500
     End Function

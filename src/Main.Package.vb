@@ -159,7 +159,7 @@ Partial Public NotInheritable Class Main
         If FilePath Is Nothing Then
             Return
         End If
-        SaveName = GetNameBeforeDot(Path.GetFileName(FilePath))
+        SaveName = CStr(GetNameBeforeDot(Path.GetFileName(FilePath)))
         Refresh()
         Log = New LogRecord()
         ' The stream is opened for read and write so the package can be changed in place.

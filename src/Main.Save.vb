@@ -68,8 +68,8 @@ Partial Public Class Main
             Application.DoEvents() : Refresh()
             Application.DoEvents()
             Status = ResourceStrings.GetString(7745)
-            MenuStrip1.Enabled = True
-            AppTabs.Enabled = True
+            ReadOnlyOff(FirstActionControl(), True)
+            ReadOnlyOff(SecondActionControl(), True)
             MessageBox.Show(ResourceStrings.GetString(7766), ResourceStrings.GetString(7847), MessageBoxButtons.OK, MessageBoxIcon.Information)
             Status = ResourceStrings.GetString(828)
             enable = True
@@ -93,8 +93,8 @@ Partial Public Class Main
             Application.DoEvents()
             Refresh()
             Status = ResourceStrings.GetString(7745)
-            MenuStrip1.Enabled = True
-            AppTabs.Enabled = True
+            ReadOnlyOff(FirstActionControl(), True)
+            ReadOnlyOff(SecondActionControl(), True)
             MessageBox.Show(ResourceStrings.GetString(7907), ResourceStrings.GetString(7847), MessageBoxButtons.OK, MessageBoxIcon.Information)
             Status = ResourceStrings.GetString(828)
             enable = True
@@ -104,8 +104,8 @@ Partial Public Class Main
         ' This finish is reached only when neither FTP nor a drive is the target.
         Refresh()
         Status = ResourceStrings.GetString(7745)
-        MenuStrip1.Enabled = True
-        AppTabs.Enabled = True
+        ReadOnlyOff(FirstActionControl(), True)
+        ReadOnlyOff(SecondActionControl(), True)
         MessageBox.Show(ResourceStrings.GetString(7980), ResourceStrings.GetString(7847), MessageBoxButtons.OK, MessageBoxIcon.Information)
         Status = ResourceStrings.GetString(828)
         enable = True
@@ -124,8 +124,8 @@ Partial Public Class Main
         Application.DoEvents()
         ' The action controls are locked here and unlocked again by the worker's finishing steps,
         ' or here when writing or replacing fails.
-        MenuStrip1.Enabled = False
-        AppTabs.Enabled = False
+        ReadOnlyOff(FirstActionControl(), False)
+        ReadOnlyOff(SecondActionControl(), False)
         Application.DoEvents()
         Status = ResourceStrings.GetString(8043)
         Application.DoEvents()
@@ -133,6 +133,7 @@ Partial Public Class Main
             Try
                 Dim i As Integer
                 Dim writer As PackageIO.IO
+                Dim placeholder As String
                 ' Each header holds the name, the little-endian size, two fixed strings at +0xC,
                 ' the little-endian starting block, and a zero 32-bit word. Size and block are
                 ' little-endian even though the stream defaults to big-endian.
@@ -150,19 +151,20 @@ Partial Public Class Main
                     writer.Close()
                     writer.Close(True, True)
                 Next
-                ' The slots from UsedSlotCount to the end are overwritten with placeholder text.
+                ' Slots from UsedSlotCount up to _entries.Length are overwritten with placeholder text.
                 For i = UsedSlotCount() To _entries.Length - 1
                     Status = ReplaceText(GetPercent(i + 1, _entries.Length, 0) & ResourceStrings.GetString(8072) & (i + 1) & ResourceStrings.GetString(2136) & _entries.Length & ResourceStrings.GetString(8107) & _entries(i).Path)
+                    placeholder = ReplaceText(ResourceStrings.GetString(8148))
                     writer = New PackageIO.IO(save, PackageIO.Endian.Big, 0L, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite)
                     writer.Seek(_entries(i).HeaderAddress)
-                    writer.WriteString(ReplaceText(ResourceStrings.GetString(8148)))
+                    writer.WriteString(placeholder)
                     writer.Close()
                     writer.Close(True, True)
                 Next
             Catch ex As Exception
                 MessageBox.Show(ex.Message)
-                MenuStrip1.Enabled = True
-                AppTabs.Enabled = True
+                ReadOnlyOff(FirstActionControl(), True)
+                ReadOnlyOff(SecondActionControl(), True)
                 enable = True
                 Exit Sub
             End Try
@@ -175,8 +177,8 @@ Partial Public Class Main
         If Not Me.LocalEntry.Replace(saveIO) Then
             MessageBox.Show(ResourceStrings.GetString(8316), ResourceStrings.GetString(8361))
             saveIO.Close()
-            MenuStrip1.Enabled = True
-            AppTabs.Enabled = True
+            ReadOnlyOff(FirstActionControl(), True)
+            ReadOnlyOff(SecondActionControl(), True)
             enable = True
             Exit Sub
         End If

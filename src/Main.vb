@@ -227,7 +227,7 @@ Partial Public NotInheritable Class Main
         End Try
         Return Nothing
     End Function
-    Public Function GetNameBeforeDot(ByVal Path As String) As String
+    Public Function GetNameBeforeDot(ByVal Path As String)
         Dim length As Integer
         Dim prefix As String = Nothing
         ' Grows the prefix until it ends in a dot, then drops the dot, so "SAVE.DAT" gives "SAVE".
@@ -268,6 +268,8 @@ Partial Public NotInheritable Class Main
             ' as locked.
             Dim stream As FileStream = System.IO.File.Open(FILENAME, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
             stream.Close()
+            stream.Dispose()
+            stream = Nothing
             IsFileLocked = False
         Catch ex As Exception
             IsFileLocked = True
