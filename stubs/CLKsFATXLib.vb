@@ -62,11 +62,10 @@ Namespace CLKsFATXLib
         End Function
 
         ''' <summary>Copies a local file into this folder under its own name.</summary>
-        Public Function CreateNewFile(ByVal localPath As String) As Structs.WriteResult
+        Public Sub CreateNewFile(ByVal localPath As String)
             Dim target = Path.Combine(_dir.FullName, Path.GetFileName(localPath))
             IO.File.Copy(localPath, target, True)
-            Return New Structs.WriteResult With {.File = New File(New FileInfo(target))}
-        End Function
+        End Sub
     End Class
 
     Public Class File
@@ -94,10 +93,4 @@ Namespace CLKsFATXLib
             _file.MoveTo(Path.Combine(_file.DirectoryName, newName))
         End Sub
     End Class
-End Namespace
-
-Namespace CLKsFATXLib.Structs
-    Public Structure WriteResult
-        Public File As File
-    End Structure
 End Namespace
